@@ -23,7 +23,8 @@ Namespace Cylaza.Sysatro.CAS.Core
         ''' </summary>
         Public Sub RunScript(ByVal objPage As Page, ByVal sScript As String, ByVal bOnce As Boolean)
             Dim sKey = If(bOnce, sScript, Guid.NewGuid().ToString())
-            ScriptManager.RegisterStartupScript(objPage, objPage.GetType(), sKey, sScript, True)
+            ' the scripts are joined on one line, and the callers' scripts need not end with a semicolon
+            ScriptManager.RegisterStartupScript(objPage, objPage.GetType(), sKey, sScript & ";", True)
         End Sub
 
         Public Function GetDateString(ByVal value As Object, ByVal sFormat As String) As String

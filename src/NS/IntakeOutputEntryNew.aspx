@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" Inherits="NS_IntakeOutputEntry" CodeFile="IntakeOutputEntryNew.aspx.vb" %>
+<%@ Page Language="vb" AutoEventWireup="false" Inherits="NS_IntakeOutputEntry" CodeBehind="../IntakeOutputEntry.aspx.vb" %>
 
 <!DOCTYPE html PUBLIC "-//W3C//DTD XHTML 1.0 Transitional//EN" "http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd">
 <html xmlns="http://www.w3.org/1999/xhtml">

@@ -1085,6 +1085,7 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
                 CalculateSumTotal()
             Case "ClearRow"
                 With rptr_InOutEntry.Controls(rptr_InOutEntry.Controls.Count - 1).Controls(0)
+                    CType(.FindControl("hdnFooterItemSlno"), HtmlInputHidden).Value = ""
                     CType(.FindControl("hdnFooterDbSlno"), HtmlInputHidden).Value = ""
                     CType(.FindControl("hdnFooterSaved"), HtmlInputHidden).Value = "N"
                     CType(.FindControl("hdnFooterCancel"), HtmlInputHidden).Value = ""

@@ -5,7 +5,7 @@ Public Class DataLayerTests
 
     Private ReadOnly _bll As New IntakeOutputBLL
 
-    Private Shared Function NewEntry(ByVal sIpNo As String, ByVal sUser As String, ByVal dUrine As Double) As IntakeOutputDto
+    Friend Shared Function NewEntry(ByVal sIpNo As String, ByVal sUser As String, ByVal dUrine As Double) As IntakeOutputDto
         Dim objDto As New IntakeOutputDto With {.IPNO = sIpNo, .US_CODE = sUser, .MultiHospitalCode = "HO1", .INDATE = Date.Now, .WEIGHT = 61,
             .ORA_SUM = 150, .PAR_SUM = 500, .INTAKE_SUM = 650, .URI_SUM = dUrine, .OUTPUT_SUM = dUrine, .BALANCE = 650 - dUrine}
         objDto.InOutItem.Add(New IntakeOuttakeItemsClass With {.INTIME = Date.Today.AddHours(8.5), .ITEM_OR = "BYM02", .VALUE_ORA = 150,

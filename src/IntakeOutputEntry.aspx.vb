@@ -1134,6 +1134,12 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
         _genFun.RunScript(Me, "ResetRepeater()", False)
     End Sub
 
+    ''' <summary>The item pickers' source: the items of a category whose names contain the typed text.</summary>
+    <System.Web.Services.WebMethod()>
+    Public Shared Function GetIntakeOutputItems(ByVal categKey As String, ByVal search As String) As Object
+        Return New IntakeOutputBLL().GetIntakeOutputItems(categKey, search).Rows.Cast(Of DataRow).Select(Function(dr) New With {.label = dr("itemname"), .code = dr("itemcode")}).ToArray()
+    End Function
+
     Protected Sub btSave_Click(sender As Object, e As EventArgs) Handles btSave.Click
         If ValidatePage() Then
             Dim objdto = New IntakeOutputDto

@@ -8,7 +8,7 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Public Class ChartPage
 
-    Private Shared ReadOnly Site As String = If(Environment.GetEnvironmentVariable("SITE_URL"), "http://127.0.0.1:8080")
+    Public Shared ReadOnly Site As String = If(Environment.GetEnvironmentVariable("SITE_URL"), "http://127.0.0.1:8080")
     Private ReadOnly _client As New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer})
     Private ReadOnly _sUrl As String
     Public Html As String

@@ -160,4 +160,14 @@ Public Class PageJobsTests
         Assert.True(sSummary.IndexOf("User: Anna Mathew") < sSummary.IndexOf("User: Rahul Nair"))
     End Sub
 
+    <Fact>
+    Public Sub ItemPickerOffersTheItemsOfItsCategoryContainingTheText()
+        Using client As New Net.Http.HttpClient
+            Dim response = client.PostAsync(ChartPage.Site & "/NS/IntakeOutputEntryNew.aspx/GetIntakeOutputItems",
+                                            New Net.Http.StringContent("{""categKey"":""IVI"",""search"":""A""}", Text.Encoding.UTF8, "application/json")).Result
+            Assert.Equal("{""d"":[{""label"":""Normal Saline 0.9%"",""code"":""IVI01""},{""label"":""Ringer Lactate"",""code"":""IVI02""}]}",
+                         response.Content.ReadAsStringAsync().Result)
+        End Using
+    End Sub
+
 End Class

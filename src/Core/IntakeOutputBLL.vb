@@ -31,6 +31,12 @@ Namespace Cylaza.Sysatro.CAS.Core
                                 New NpgsqlParameter("latest", bLatestOfUser), New NpgsqlParameter("today", Date.Today))
         End Function
 
+        ''' <summary>The items of a category (its key in the chart's master row) whose names contain sSearch, for the page's item pickers.</summary>
+        Public Function GetIntakeOutputItems(ByVal sCategKey As String, ByVal sSearch As String) As DataTable
+            Return GetDataTable("SELECT itemcode, itemname FROM io_items WHERE categkey = @key AND strpos(lower(itemname), lower(@search)) > 0 ORDER BY itemname",
+                                New NpgsqlParameter("key", sCategKey), New NpgsqlParameter("search", sSearch))
+        End Function
+
         ''' <summary>The sums of each saved entry of the patient.</summary>
         Public Function GetSumDataForIntakeOutput(ByVal sIpNo As String) As DataTable
             Return GetDataTable("SELECT slno, ora_sum, par_sum, intake_sum, isn_bladder, uri_sum, isn_giloseryantube, isn_giloseother, " &

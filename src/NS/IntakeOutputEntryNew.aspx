@@ -7,9 +7,12 @@
     <link href="../css/EMRPatientRecord.css" rel="stylesheet" type="text/css" />
     <link href="../css/NSStyle.css" rel="stylesheet" type="text/css" />
     <link href="../css/EMRStyle.css" rel="stylesheet" type="text/css" />
-    <link href="../jqueryui/css/cupertino/jquery-ui-1.10.0.custom.css" rel="stylesheet" type="text/css" />
+    <link href="../node_modules/jquery-ui/dist/themes/cupertino/jquery-ui.min.css" rel="stylesheet" type="text/css" />
     <link href="../CSS/jquery.datetimepicker.css" rel="stylesheet" type="text/css" />
     <link href="../CSS/jquery-DT-pagination.css" rel="stylesheet" type="text/css" />
+    <script src="../node_modules/jquery/dist/jquery.min.js" type="text/javascript"></script>
+    <script src="../node_modules/jquery-ui/dist/jquery-ui.min.js" type="text/javascript"></script>
+    <script src="IntakeOutputEntryNew.js" type="text/javascript"></script>
     <style type="text/css">
         .INBCol
         {
@@ -26,6 +29,9 @@
     <div id="SummaryDiv">
         <asp:ScriptManager ID="ScriptManager1" runat="server">
         </asp:ScriptManager>
+        <div id="divMessage" style="display: none; position: fixed; top: 10px; right: 10px; padding: 8px 16px;
+            background-color: #C2D7F9; font-weight: bold;">
+        </div>
         <div id="div_pageState">
             <input type="hidden" runat="server" id="hdnBedCode" />
             <input type="hidden" runat="server" id="hdnInpatNo" />

@@ -17,6 +17,14 @@ Public Class PageJobsTests
     End Sub
 
     <Fact>
+    Public Sub OpenWithoutSessionGoesToTheSignIn()
+        Using client As New Net.Http.HttpClient(New Net.Http.HttpClientHandler With {.AllowAutoRedirect = False})
+            Dim response = client.GetAsync(ChartPage.Site & "/NS/IntakeOutputEntryNew.aspx?IpNo=IP1001&Pt_No=PT5001").Result
+            Assert.Equal("/SignIn.axd?ReturnUrl=%2fNS%2fIntakeOutputEntryNew.aspx%3fIpNo%3dIP1001%26Pt_No%3dPT5001", response.Headers.Location.OriginalString)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub OpenShowsThePatientAndTodaysEntryOfThisUser()
         Dim sIpNo = NewPatient()
         Dim saved = New IntakeOutputBLL().SaveNewInoutEntry(DataLayerTests.NewEntry(sIpNo, "NURSE1", 200))

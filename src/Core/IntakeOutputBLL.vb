@@ -82,8 +82,9 @@ Namespace Cylaza.Sysatro.CAS.Core
                         End With
                         objDto.SLNO = CStr(cmd.ExecuteScalar())
                     End Using
+                    Dim iSlno = CInt(objDto.SLNO)
                     Using cmd As New NpgsqlCommand("DELETE FROM io_entry_items WHERE slno = @slno", con, tran)
-                        cmd.Parameters.AddWithValue("slno", CInt(objDto.SLNO))
+                        cmd.Parameters.AddWithValue("slno", iSlno)
                         cmd.ExecuteNonQuery()
                     End Using
                     For Each objItem In objDto.InOutItem
@@ -92,7 +93,7 @@ Namespace Cylaza.Sysatro.CAS.Core
                                                        "VALUES (@slno, @intime, NULLIF(@item_or, ''), @value_ora, NULLIF(@item_par, ''), @value_par, @bladder, " &
                                                        "@urine, @ryans, NULLIF(@other_item, ''), @other, @stool, @drain, @remarks)", con, tran)
                             With cmd.Parameters
-                                .AddWithValue("slno", CInt(objDto.SLNO))
+                                .AddWithValue("slno", iSlno)
                                 .AddWithValue("intime", objItem.INTIME)
                                 .AddWithValue("item_or", If(objItem.ITEM_OR, ""))
                                 .AddWithValue("value_ora", objItem.VALUE_ORA)

@@ -388,7 +388,7 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
             Next
             Return objNS_BLL.SaveNewInoutEntry(objddto)
         Catch ex As Exception
-
+            _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl(), ex, "", "")
             Return Nothing
         End Try
     End Function

@@ -323,7 +323,7 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
             objddto = New IntakeOutputDto
             objNS_BLL = New IntakeOutputBLL
 
-            strDate = CStr(Nothing)
+            strDate = Nothing
             objddto.WEIGHT = Convert.ToDouble(txt_PatWeight.Value)
             objddto.SLNO = hdnDbserialNo.Value
             objddto.IPNO = Request.QueryString("IpNo").ToString().Trim()
@@ -331,7 +331,7 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
             objddto.MultiHospitalCode = CStr(Session("HoCode"))
             objddto.INDATE = DateTime.Now
             With rptr_InOutEntry.Controls(0).Controls(0)
-                strDate = CStr(CType(.FindControl("txtDate"), HtmlInputText).Value)
+                strDate = CType(.FindControl("txtDate"), HtmlInputText).Value
 
 
                 objddto.ORA_SUM = CDbl(IIf(CType(.FindControl("hdnFirstInTotal"), HtmlInputHidden).Value.Trim.Length = 0, 0, CType(.FindControl("hdnFirstInTotal"), HtmlInputHidden).Value))
@@ -368,10 +368,10 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
 
                     objItem.INTIME = Convert.ToDateTime(strTime, timeFormat_dtPickers)
 
-                    objItem.ITEM_OR = CStr(CType(rptItem.FindControl("hdn_ByMouthItemCode"), HtmlInputHidden).Value)
+                    objItem.ITEM_OR = CType(rptItem.FindControl("hdn_ByMouthItemCode"), HtmlInputHidden).Value
                     objItem.VALUE_ORA = CDbl(IIf(CType(rptItem.FindControl("hdn_ByMouthItemVal"), HtmlInputHidden).Value.Trim.Length = 0, 0, CType(rptItem.FindControl("hdn_ByMouthItemVal"), HtmlInputHidden).Value))
 
-                    objItem.ITEM_PAR = CStr(CType(rptItem.FindControl("hdn_IVItemCode"), HtmlInputHidden).Value)
+                    objItem.ITEM_PAR = CType(rptItem.FindControl("hdn_IVItemCode"), HtmlInputHidden).Value
                     objItem.VALUE_PAR = CDbl(IIf(CType(rptItem.FindControl("hdn_IVItemVal"), HtmlInputHidden).Value.Trim.Length = 0, 0, CType(rptItem.FindControl("hdn_IVItemVal"), HtmlInputHidden).Value))
 
                     objItem.ION_BLADDER = CDbl(IIf(CType(rptItem.FindControl("hdn_BladderIrreg"), HtmlInputHidden).Value.Trim.Length = 0, 0, CType(rptItem.FindControl("hdn_BladderIrreg"), HtmlInputHidden).Value))
@@ -491,38 +491,38 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
                     iOut_GI_Other = 0
                     iOut_Drain = 0
                     sSummary.AppendLine("<tr>")
-                    sSummary.AppendLine("<td>" & HtmlText(CType(row, DataRow)("INDATETIME")) & "</td>")
-                    sSummary.AppendLine("<td>" & HtmlText(CType(row, DataRow)("BymItem")) & "</td>")
-                    sSummary.AppendLine("<td style='text-align:right'>" & CType(row, DataRow)("VALUE_ORA") & "</td>")
-                    If Not IsDBNull(CType(row, DataRow)("VALUE_ORA")) Then iIn_By_Mouth = Val(CType(row, DataRow)("VALUE_ORA")) Else iIn_By_Mouth = 0
+                    sSummary.AppendLine("<td>" & HtmlText(row("INDATETIME")) & "</td>")
+                    sSummary.AppendLine("<td>" & HtmlText(row("BymItem")) & "</td>")
+                    sSummary.AppendLine("<td style='text-align:right'>" & row("VALUE_ORA") & "</td>")
+                    If Not IsDBNull(row("VALUE_ORA")) Then iIn_By_Mouth = Val(row("VALUE_ORA")) Else iIn_By_Mouth = 0
 
-                    sSummary.AppendLine("<td>" & HtmlText(CType(row, DataRow)("IVIItem")) & "</td>")
-                    sSummary.AppendLine("<td style='text-align:right'>" & CType(row, DataRow)("VALUE_PAR") & "</td>")
-                    If Not IsDBNull(CType(row, DataRow)("VALUE_PAR")) Then iIn_IV = Val(CType(row, DataRow)("VALUE_PAR")) Else iIn_IV = 0
+                    sSummary.AppendLine("<td>" & HtmlText(row("IVIItem")) & "</td>")
+                    sSummary.AppendLine("<td style='text-align:right'>" & row("VALUE_PAR") & "</td>")
+                    If Not IsDBNull(row("VALUE_PAR")) Then iIn_IV = Val(row("VALUE_PAR")) Else iIn_IV = 0
 
                     sSummary.AppendLine("<td style='text-align:right'>" & iIn_By_Mouth + iIn_IV & "</td>")
 
 
-                    sSummary.AppendLine("<td style='text-align:right'>" & CType(row, DataRow)("ION_BLADDER") & "</td>")
-                    If Not IsDBNull(CType(row, DataRow)("ION_BLADDER")) Then iIn_TOTAL = Val(CType(row, DataRow)("ION_BLADDER")) Else iIn_TOTAL = 0
+                    sSummary.AppendLine("<td style='text-align:right'>" & row("ION_BLADDER") & "</td>")
+                    If Not IsDBNull(row("ION_BLADDER")) Then iIn_TOTAL = Val(row("ION_BLADDER")) Else iIn_TOTAL = 0
 
-                    sSummary.AppendLine("<td style='text-align:right'>" & CType(row, DataRow)("OUT_URINE") & "</td>")
-                    If Not IsDBNull(CType(row, DataRow)("OUT_URINE")) Then iOut_Urine = Val(CType(row, DataRow)("OUT_URINE")) Else iOut_Urine = 0
+                    sSummary.AppendLine("<td style='text-align:right'>" & row("OUT_URINE") & "</td>")
+                    If Not IsDBNull(row("OUT_URINE")) Then iOut_Urine = Val(row("OUT_URINE")) Else iOut_Urine = 0
 
-                    sSummary.AppendLine("<td style='text-align:right'>" & CType(row, DataRow)("ION_GILOSERYANTUBE") & "</td>")
-                    If Not IsDBNull(CType(row, DataRow)("ION_GILOSERYANTUBE")) Then iOut_GI_Aspiration = Val(CType(row, DataRow)("ION_GILOSERYANTUBE")) Else iOut_GI_Aspiration = 0
+                    sSummary.AppendLine("<td style='text-align:right'>" & row("ION_GILOSERYANTUBE") & "</td>")
+                    If Not IsDBNull(row("ION_GILOSERYANTUBE")) Then iOut_GI_Aspiration = Val(row("ION_GILOSERYANTUBE")) Else iOut_GI_Aspiration = 0
 
-                    sSummary.AppendLine("<td>" & HtmlText(CType(row, DataRow)("GILOtherItem")) & "</td>")
-                    sSummary.AppendLine("<td style='text-align:right'>" & CType(row, DataRow)("ION_GILOSEOTHER") & "</td>")
-                    If Not IsDBNull(CType(row, DataRow)("ION_GILOSEOTHER")) Then iOut_GI_Other = Val(CType(row, DataRow)("ION_GILOSEOTHER")) Else iOut_GI_Other = 0
+                    sSummary.AppendLine("<td>" & HtmlText(row("GILOtherItem")) & "</td>")
+                    sSummary.AppendLine("<td style='text-align:right'>" & row("ION_GILOSEOTHER") & "</td>")
+                    If Not IsDBNull(row("ION_GILOSEOTHER")) Then iOut_GI_Other = Val(row("ION_GILOSEOTHER")) Else iOut_GI_Other = 0
 
-                    sSummary.AppendLine("<td style='width: 70px'><span style='white-space: pre-wrap; word-break: break-word;'>" & HtmlText(CType(row, DataRow)("IOC_GILOSESTOOL")) & "</span></td>")
+                    sSummary.AppendLine("<td style='width: 70px'><span style='white-space: pre-wrap; word-break: break-word;'>" & HtmlText(row("IOC_GILOSESTOOL")) & "</span></td>")
 
-                    sSummary.AppendLine("<td style='text-align:right'>" & CType(row, DataRow)("ION_DRAIN") & "</td>")
-                    If Not IsDBNull(CType(row, DataRow)("ION_DRAIN")) Then iOut_Drain = Val(CType(row, DataRow)("ION_DRAIN")) Else iOut_Drain = 0
+                    sSummary.AppendLine("<td style='text-align:right'>" & row("ION_DRAIN") & "</td>")
+                    If Not IsDBNull(row("ION_DRAIN")) Then iOut_Drain = Val(row("ION_DRAIN")) Else iOut_Drain = 0
 
                     sSummary.AppendLine("<td style='text-align:right'>" & iOut_Urine + iOut_GI_Aspiration + iOut_GI_Other + iOut_Drain & "</td>")
-                    sSummary.AppendLine("<td style='width: 70px'><span style='white-space: pre-wrap; word-break: break-word;'>" & HtmlText(CType(row, DataRow)("IOC_REMARKS")) & "</span></td>")
+                    sSummary.AppendLine("<td style='width: 70px'><span style='white-space: pre-wrap; word-break: break-word;'>" & HtmlText(row("IOC_REMARKS")) & "</span></td>")
 
                     sSummary.AppendLine("</tr>")
                     strUserName = CStr(row("USC_NAME"))

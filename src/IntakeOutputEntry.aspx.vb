@@ -16,7 +16,6 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
         Try
 
             objInPtBll = New InPatientBLL
-            dtPT = New DataTable
 
             dtPT = objInPtBll.GetInPatientInfo(Request.QueryString("IpNo").ToString())
             divLbl_pId.InnerText = Request.QueryString("Pt_No").ToString()
@@ -66,7 +65,6 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
         Dim drNew As DataRow
 
         objNs_Bll = New IntakeOutputBLL
-        dt = New DataTable
 
         'Define columns for header df data
         dtRepeaterHeader.Columns.Add("ItemSlno")
@@ -206,7 +204,7 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
     End Sub
 
     Private Sub SetHeaderForIntakeOutputEntryTable()
-        Dim dtHeader = New DataTable
+        Dim dtHeader As DataTable
         Dim objNs_Bll As IntakeOutputBLL
         objNs_Bll = New IntakeOutputBLL
         dtHeader = objNs_Bll.GetInTakeOutputMaster("")
@@ -395,10 +393,9 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
 
 
     Private Sub ShowPatientInOutSummary()
-        Dim inTakeOutputMasters = New DataTable
-        Dim totalCountAccordMasters = New DataTable
-        Dim previousEntries = New DataTable
-        Dim sSumEntries = New DataTable
+        Dim inTakeOutputMasters As DataTable
+        Dim previousEntries As DataTable
+        Dim sSumEntries As DataTable
         Dim objNs_Bll As IntakeOutputBLL
 
         Dim sSummary As New System.Text.StringBuilder
@@ -626,7 +623,6 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
         Dim GiveEntryflag As Boolean = False
 
         objNs_Bll = New IntakeOutputBLL
-        dt = New DataTable
 
         'Define columns for header df data
         dtRepeaterHeader.Columns.Add("ItemSlno")
@@ -1142,8 +1138,7 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
 
     Protected Sub btSave_Click(sender As Object, e As EventArgs) Handles btSave.Click
         If ValidatePage() Then
-            Dim objdto = New IntakeOutputDto
-            objdto = Save()
+            Dim objdto As IntakeOutputDto = Save()
             If Not IsNothing(objdto) Then
                 hdnDbserialNo.Value = objdto.SLNO
                 ShowPatientInOutSummary()

@@ -106,7 +106,7 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
             For iRowCount As Integer = 0 To dt.Rows.Count - 1
 
                 ''''''for In then Out Summation
-                Dim In_By_Mouth As Integer = 0, In_IV As Integer = 0, Out_Urine_Values As Integer = 0, Out_Gi_Aspiration_Values As Integer = 0, Out_Gi_Other_Values As Integer = 0, Out_Drain_Values As Integer = 0, Out_BladderIrrs_Values As Integer = 0
+                Dim In_By_Mouth As Integer = 0, In_IV As Integer = 0, Out_Urine_Values As Integer = 0, Out_Gi_Aspiration_Values As Integer = 0, Out_Gi_Other_Values As Integer = 0, Out_Drain_Values As Integer = 0, In_BladderIrrs_Values As Integer = 0
 
                 drNew = dtRepeaterHeader.NewRow()
                 drNew("ItemSlno") = dt.Rows(iRowCount)("INSLNO")
@@ -142,7 +142,7 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
 
                 If Not IsDBNull(dt.Rows(iRowCount)("ION_BLADDER")) Then
                     drNew("BladderIrreg") = dt.Rows(iRowCount)("ION_BLADDER")
-                    Out_BladderIrrs_Values = Val(dt.Rows(iRowCount)("ION_BLADDER"))
+                    In_BladderIrrs_Values = Val(dt.Rows(iRowCount)("ION_BLADDER"))
                 Else
                     drNew("BladderIrreg") = ""
                 End If
@@ -187,7 +187,7 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
 
                 drNew("TotalOut") = Out_Urine_Values + Out_Gi_Aspiration_Values + Out_Gi_Other_Values + Out_Drain_Values
 
-                drNew("InOutBal") = In_By_Mouth + In_IV + Out_BladderIrrs_Values - (Out_Urine_Values + Out_Gi_Aspiration_Values + Out_Gi_Other_Values + Out_Drain_Values)
+                drNew("InOutBal") = In_By_Mouth + In_IV + In_BladderIrrs_Values - (Out_Urine_Values + Out_Gi_Aspiration_Values + Out_Gi_Other_Values + Out_Drain_Values)
                 drNew("InOutRemarks") = dt.Rows(iRowCount)("IOC_REMARKS")
 
                 dtRepeaterHeader.Rows.Add(drNew)
@@ -350,9 +350,9 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
 
             End With
 
-            For iItemCOunt As Integer = 0 To rptr_InOutEntry.Items.Count - 1
+            For iItemCount As Integer = 0 To rptr_InOutEntry.Items.Count - 1
                 objItem = New IntakeOuttakeItemsClass
-                rptItem = rptr_InOutEntry.Items(iItemCOunt)
+                rptItem = rptr_InOutEntry.Items(iItemCount)
                 If CType(rptItem.FindControl("hdn_Cancel"), HtmlInputHidden).Value <> "C" Then
 
                     If Not IsNothing(strDate) Then
@@ -401,7 +401,7 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
         Dim sSummary As New System.Text.StringBuilder
         Dim iIn_By_Mouth As Integer = 0
         Dim iIn_IV As Integer = 0
-        Dim iIn_TOTAL As Integer = 0
+        Dim iIn_Bladder As Integer = 0
         Dim iOut_Urine As Integer = 0
         Dim iOut_GI_Aspiration As Integer = 0
         Dim iOut_GI_Other As Integer = 0
@@ -482,7 +482,7 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
                 For Each row In drPrevious
                     iIn_By_Mouth = 0
                     iIn_IV = 0
-                    iIn_TOTAL = 0
+                    iIn_Bladder = 0
                     iOut_Urine = 0
                     iOut_GI_Aspiration = 0
                     iOut_GI_Other = 0
@@ -501,7 +501,7 @@ Partial Class NS_IntakeOutputEntry : Inherits System.Web.UI.Page
 
 
                     sSummary.AppendLine("<td style='text-align:right'>" & row("ION_BLADDER") & "</td>")
-                    If Not IsDBNull(row("ION_BLADDER")) Then iIn_TOTAL = Val(row("ION_BLADDER")) Else iIn_TOTAL = 0
+                    If Not IsDBNull(row("ION_BLADDER")) Then iIn_Bladder = Val(row("ION_BLADDER")) Else iIn_Bladder = 0
 
                     sSummary.AppendLine("<td style='text-align:right'>" & row("OUT_URINE") & "</td>")
                     If Not IsDBNull(row("OUT_URINE")) Then iOut_Urine = Val(row("OUT_URINE")) Else iOut_Urine = 0
